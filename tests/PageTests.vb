@@ -1,0 +1,51 @@
+Imports System.IO
+Imports System.Web
+Imports System.Web.Hosting
+Imports Xunit
+
+' Runs pages of bin/site through ASP.NET's own hosting, in the application domain it makes for that folder.
+Public Class PageHost
+	Inherits MarshalByRefObject
+
+	Public Function Run(ByVal page As String, ByVal query As String, ByVal agent As String) As String
+		Dim writer As New StringWriter()
+		HttpRuntime.ProcessRequest(New AgentRequest(page, query, writer, agent))
+		Return writer.ToString()
+	End Function
+
+	Private Class AgentRequest
+		Inherits SimpleWorkerRequest
+
+		Private ReadOnly agent As String
+
+		Public Sub New(ByVal page As String, ByVal query As String, ByVal writer As TextWriter, ByVal agent As String)
+			MyBase.New(page, query, writer)
+			Me.agent = agent
+		End Sub
+
+		Public Overrides Function GetKnownRequestHeader(ByVal index As Integer) As String
+			If index = HeaderUserAgent Then Return agent
+			Return MyBase.GetKnownRequestHeader(index)
+		End Function
+	End Class
+End Class
+
+Public Class PageTests
+	Private Const Chrome As String = "Mozilla/5.0 (X11; Linux x86_64) AppleWebKit/537.36 (KHTML, like Gecko) Chrome/131.0.0.0 Safari/537.36"
+
+	Private Shared ReadOnly Host As PageHost = CType(ApplicationHost.CreateApplicationHost(GetType(PageHost), "/",
+		Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, ".."))), PageHost)
+
+	<Fact>
+	Public Sub OtherBrowsersGetObjectTags()
+		Dim html As String = Host.Run("Default.aspx", "", Chrome)
+		Assert.Contains("<object type='application/x-shockwave-flash' id='Movie' data='movie.swf' width='320' height='240' bgcolor='#0AFF00' play='true' loop='false' quality='Best' />", html)
+		Assert.Contains("<object type='application/x-shockwave-flash' id='Defaults' data='movie.swf' width='100' height='100' play='true' loop='true' quality='AutoHigh' />", html)
+		Assert.DoesNotContain("CreateIEFlash", html)
+	End Sub
+
+	<Fact>
+	Public Sub BlankFlashFileFailsAtRender()
+		Assert.Contains("FlashFile property is missing", Host.Run("Missing.aspx", "", Chrome))
+	End Sub
+End Class
