@@ -8,6 +8,8 @@ Imports System.ComponentModel
 Imports System.Reflection
 Imports System.ComponentModel.Design
 
+<Assembly: WebResource("BriraVik.flasher.js", "text/javascript")>
+
 <DefaultProperty("FlashFile"), ToolboxData("<{0}:Flasher runat=server></{0}:Flasher>")> _
 Public Class Flasher
 	Inherits System.Web.UI.Control

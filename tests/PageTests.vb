@@ -1,4 +1,5 @@
 Imports System.IO
+Imports System.Text.RegularExpressions
 Imports System.Web
 Imports System.Web.Hosting
 Imports Xunit
@@ -32,6 +33,7 @@ End Class
 
 Public Class PageTests
 	Private Const Chrome As String = "Mozilla/5.0 (X11; Linux x86_64) AppleWebKit/537.36 (KHTML, like Gecko) Chrome/131.0.0.0 Safari/537.36"
+	Private Const IE As String = "Mozilla/4.0 (compatible; MSIE 6.0; Windows NT 5.1)"
 
 	Private Shared ReadOnly Host As PageHost = CType(ApplicationHost.CreateApplicationHost(GetType(PageHost), "/",
 		Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, ".."))), PageHost)
@@ -42,6 +44,17 @@ Public Class PageTests
 		Assert.Contains("<object type='application/x-shockwave-flash' id='Movie' data='movie.swf' width='320' height='240' bgcolor='#0AFF00' play='true' loop='false' quality='Best' />", html)
 		Assert.Contains("<object type='application/x-shockwave-flash' id='Defaults' data='movie.swf' width='100' height='100' play='true' loop='true' quality='AutoHigh' />", html)
 		Assert.DoesNotContain("CreateIEFlash", html)
+	End Sub
+
+	<Fact>
+	Public Sub InternetExplorerGetsTheScriptAndItsCalls()
+		Dim html As String = Host.Run("Default.aspx", "", IE)
+		Assert.Contains("<script language='JavaScript'>CreateIEFlash('Movie','movie.swf',320,240,'#0AFF00',true,false,'Best');</script>", html)
+		Assert.Contains("<script language='JavaScript'>CreateIEFlash('Defaults','movie.swf',100,100,'',true,true,'AutoHigh');</script>", html)
+		Dim src As Match = Regex.Match(html, "<script src=""/WebResource\.axd\?([^""]+)""")
+		Assert.True(src.Success, html)
+		Dim script As String = Host.Run("WebResource.axd", HttpUtility.HtmlDecode(src.Groups(1).Value), IE)
+		Assert.Contains("function CreateIEFlash(id, file, width, height, bgcolor, play, loop, quality)", script)
 	End Sub
 
 	<Fact>
