@@ -228,6 +228,8 @@ Public Class Flasher
 			.Append("' quality='")
 			' The enum name is written as it stands, for example "AutoHigh".
 			.Append(Me.Quality.ToString)
+			.Append("' menu='")
+			.Append(Me.Menu.ToString.ToLower)
 			.Append("' />")
 
 			output.Write(.ToString)
@@ -254,7 +256,9 @@ Public Class Flasher
 			.Append(Me.Loop.ToString.ToLower)
 			.Append(",'")
 			.Append(Me.Quality.ToString)
-			.Append("');")
+			.Append("',")
+			.Append(Me.Menu.ToString.ToLower)
+			.Append(");")
 
 			output.Write("<script language='JavaScript'>")
 			output.Write(.ToString)

@@ -41,20 +41,20 @@ Public Class PageTests
 	<Fact>
 	Public Sub OtherBrowsersGetObjectTags()
 		Dim html As String = Host.Run("Default.aspx", "", Chrome)
-		Assert.Contains("<object type='application/x-shockwave-flash' id='Movie' data='movie.swf' width='320' height='240' bgcolor='#0AFF00' play='true' loop='false' quality='Best' />", html)
-		Assert.Contains("<object type='application/x-shockwave-flash' id='Defaults' data='movie.swf' width='100' height='100' play='true' loop='true' quality='AutoHigh' />", html)
+		Assert.Contains("<object type='application/x-shockwave-flash' id='Movie' data='movie.swf' width='320' height='240' bgcolor='#0AFF00' play='true' loop='false' quality='Best' menu='false' />", html)
+		Assert.Contains("<object type='application/x-shockwave-flash' id='Defaults' data='movie.swf' width='100' height='100' play='true' loop='true' quality='AutoHigh' menu='true' />", html)
 		Assert.DoesNotContain("CreateIEFlash", html)
 	End Sub
 
 	<Fact>
 	Public Sub InternetExplorerGetsTheScriptAndItsCalls()
 		Dim html As String = Host.Run("Default.aspx", "", IE)
-		Assert.Contains("<script language='JavaScript'>CreateIEFlash('Movie','movie.swf',320,240,'#0AFF00',true,false,'Best');</script>", html)
-		Assert.Contains("<script language='JavaScript'>CreateIEFlash('Defaults','movie.swf',100,100,'',true,true,'AutoHigh');</script>", html)
+		Assert.Contains("<script language='JavaScript'>CreateIEFlash('Movie','movie.swf',320,240,'#0AFF00',true,false,'Best',false);</script>", html)
+		Assert.Contains("<script language='JavaScript'>CreateIEFlash('Defaults','movie.swf',100,100,'',true,true,'AutoHigh',true);</script>", html)
 		Dim src As Match = Regex.Match(html, "<script src=""/WebResource\.axd\?([^""]+)""")
 		Assert.True(src.Success, html)
 		Dim script As String = Host.Run("WebResource.axd", HttpUtility.HtmlDecode(src.Groups(1).Value), IE)
-		Assert.Contains("function CreateIEFlash(id, file, width, height, bgcolor, play, loop, quality)", script)
+		Assert.Contains("function CreateIEFlash(id, file, width, height, bgcolor, play, loop, quality, menu)", script)
 	End Sub
 
 	<Fact>
