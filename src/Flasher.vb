@@ -149,8 +149,6 @@ Public Class Flasher
 
 	'Handles OnPreRender mostly for including Script File
 	Protected Overrides Sub OnPreRender(ByVal e As EventArgs)
-		Dim br As System.Web.HttpBrowserCapabilities
-
 		MyBase.OnPreRender(e)
 
 		' In the designer the browser and script checks are skipped.
@@ -158,22 +156,16 @@ Public Class Flasher
 			Exit Sub
 		End If
 
-		br = Context.Request.Browser
-
 		'Let's check that it's IE
-		If br.Browser.ToString.ToUpper = "IE" Then
+		If Context.Request.Browser.Browser.ToUpper = "IE" Then
 			' RenderForIE writes a call to CreateIEFlash, which this embedded script has to
 			' supply. The browser test here must match the one in Render, or IE gets a call
 			' with nothing behind it.
 			Page.ClientScript.RegisterClientScriptResource(Me.GetType(), "BriraVik.flasher.js")
 		End If
-
-		br = Nothing
 	End Sub
 
 	Protected Overrides Sub Render(ByVal output As System.Web.UI.HtmlTextWriter)
-		Dim br As System.Web.HttpBrowserCapabilities
-
 		If DesignMode Then
 			Exit Sub
 		End If
@@ -185,19 +177,15 @@ Public Class Flasher
 			Throw New ArgumentNullException("FlashFile property is missing")
 		End If
 
-		br = Context.Request.Browser
-
 		' This is the same browser test as in OnPreRender, so the script was registered only
 		' for the IE branch.
-		If br.Browser.ToString.ToUpper = "IE" Then
+		If Context.Request.Browser.Browser.ToUpper = "IE" Then
 			'Render IE specific flash code
 			RenderForIE(output)
 		Else
 			'Render flash code for all other browsers
 			RenderForAlt(output)
 		End If
-
-		br = Nothing
 	End Sub
 
 
